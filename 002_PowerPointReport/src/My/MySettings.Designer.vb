@@ -40,4 +40,17 @@ Namespace My
             End Get
         End Property
     End Class
+
+    ''' <summary>
+    ''' My.Settings: the shared settings instance.
+    ''' </summary>
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As MySettings
+            Get
+                Return MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
