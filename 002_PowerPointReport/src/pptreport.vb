@@ -650,7 +650,9 @@ Public Class PPTReport
             nNum = CInt(sPicName)
             If nNum = 1 Then
                 ' PT entry lines hold one token between the flag and the path, and the other lines
-                ' hold four. The rest of the line, spaces included, is the path.
+                ' hold four. The flag goes first, then those tokens, and the rest of the line,
+                ' spaces included, is the path.
+                TrimToNext(sBuf, sBuf)
                 If bPTBlock Then
                     TrimToNext(sBuf, sBuf)
                 Else
