@@ -63,18 +63,17 @@ Public Class ReportTests
         Assert.Throws(Of ArgumentException)(Sub() Call New PPTReport().CreateFile(Template, Data, Output))
 
         Dim Slides As XElement() = XElement.Load(Output).Elements("slide").ToArray()
-        Dim Text = Function(Slide As Integer, Shape As Integer) Slides(Slide - 1).Elements("shape")(Shape - 1).Value
-        Dim Attribute = Function(Slide As Integer, Shape As Integer, Name As String) Slides(Slide - 1).Elements("shape")(Shape - 1).Attribute(Name).Value
+        Dim ShapeAt = Function(Slide As Integer, Shape As Integer) Slides(Slide - 1).Elements("shape")(Shape - 1)
 
-        Assert.Equal("Program", Text(1, 1))
+        Assert.Equal("Program", ShapeAt(1, 1).Value)
         Assert.Equal({"Cover Study", "2026-01-02", "Molding", "Institute", "Author"}, Slides(2).Elements("shape").Take(5).Select(Function(S) S.Value))
-        Assert.Equal("Intro one" & vbCr & "Intro two", Text(4, 1))
-        Assert.Equal("Flow result", Text(11, 1))
-        Assert.Equal("The note", Text(15, 1))
-        Assert.Equal(D & "cover.png", Attribute(3, 7, "picture"))
-        Assert.Equal(D & "cover.png", Attribute(4, 3, "picture"))
-        Assert.Equal(D & "model1.png", Attribute(6, 3, "picture"))
-        Assert.Equal(D & "model2.png", Attribute(6, 4, "picture"))
+        Assert.Equal("Intro one" & vbCr & "Intro two", ShapeAt(4, 1).Value)
+        Assert.Equal("Flow result", ShapeAt(11, 1).Value)
+        Assert.Equal("The note", ShapeAt(15, 1).Value)
+        Assert.Equal(D & "cover.png", ShapeAt(3, 7).@picture)
+        Assert.Equal(D & "cover.png", ShapeAt(4, 3).@picture)
+        Assert.Equal(D & "model1.png", ShapeAt(6, 3).@picture)
+        Assert.Equal(D & "model2.png", ShapeAt(6, 4).@picture)
 
         ' Two kept PT_P pictures give two slides. Empty sections show No Data. The flow movie takes
         ' the flow slide and its pictures follow. The user picture whose file is missing is dropped.
@@ -83,11 +82,11 @@ Public Class ReportTests
                      Slides.Skip(15).Select(Function(S) S.Elements("shape")(0).Value))
         Assert.Equal({"Temp desc", "Pressure desc", "", "", "Fill desc", "Speed desc", "", "", "Deflection desc", "Gate desc"},
                      Slides.Skip(15).Select(Function(S) S.Elements("shape")(1).Value))
-        Assert.Equal(D & "a_PT_P_1_Temp.png", Attribute(16, 4, "picture"))
-        Assert.Equal(D & "a_PT_P_3_Pressure.png", Attribute(17, 4, "picture"))
-        Assert.Equal(D & "flow.avi", Attribute(19, 4, "media"))
-        Assert.Equal(D & "a_FLOW_Fill.png", Attribute(20, 4, "picture"))
-        Assert.Equal(D & "gate.png", Attribute(25, 4, "picture"))
+        Assert.Equal(D & "a_PT_P_1_Temp.png", ShapeAt(16, 4).@picture)
+        Assert.Equal(D & "a_PT_P_3_Pressure.png", ShapeAt(17, 4).@picture)
+        Assert.Equal(D & "flow.avi", ShapeAt(19, 4).@media)
+        Assert.Equal(D & "a_FLOW_Fill.png", ShapeAt(20, 4).@picture)
+        Assert.Equal(D & "gate.png", ShapeAt(25, 4).@picture)
         Assert.Equal(3, Slides(17).Elements("shape").Count())
     End Sub
 
