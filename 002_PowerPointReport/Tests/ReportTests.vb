@@ -39,7 +39,7 @@ Public Class ReportTests
             File.WriteAllText(Path.Combine(Dir, Name), "")
         Next
         Dim D As String = Dir & "/"
-        File.WriteAllLines(Data, {
+        Dim Lines As String() = {
             "2009 1.0", "[Cover]", "Cover Study", "2026-01-02", "Molding", "Institute", "Author",
             "[Introduction]", "Intro one", "Intro two", "[Summary]", "Summary", "[Note]", "The note", "",
             "[Figures_PT]", "3",
@@ -57,7 +57,8 @@ Public Class ReportTests
             "[Program]", "Program", "[INFO_MODEL]", "Model", "[INFO_MATERIAL]", "Material",
             "[INFO_PROCESS_FLPK]", "Fill and pack", "[INFO_PROCESS_COOL]", "Cool", "[INFO_PROCESS_WARP]", "Warp",
             "[SUMMARY_FLOW]", "Flow result", "[SUMMARY_PACK]", "Pack result", "[SUMMARY_COOL]", "Cool result",
-            "[SUMMARY_WARP]", "Warp result", "[EOF]"})
+            "[SUMMARY_WARP]", "Warp result", "[EOF]"}
+        File.WriteAllLines(Data, Lines)
 
         ' The save is done before the final COM release, which throws on the stand-in's objects.
         Assert.Throws(Of ArgumentException)(Sub() Call New PPTReport().CreateFile(Template, Data, Output))
@@ -88,6 +89,16 @@ Public Class ReportTests
         Assert.Equal(D & "a_FLOW_Fill.png", ShapeAt(20, 4).@picture)
         Assert.Equal(D & "gate.png", ShapeAt(25, 4).@picture)
         Assert.Equal(3, Slides(17).Elements("shape").Count())
+
+        ' A movie with no pictures of its section takes the section's one slide, under its own title.
+        File.WriteAllText(D & "warp.avi", "")
+        Dim NoMovieSectionPictures As String() = Lines.Take(Array.IndexOf(Lines, "[Figures_MV]") + 1).Concat({"0"}).Concat(Lines.Skip(Array.IndexOf(Lines, "[Figures_ADD]"))).ToArray()
+        File.WriteAllLines(Data, NoMovieSectionPictures)
+        Assert.Throws(Of ArgumentException)(Sub() Call New PPTReport().CreateFile(Template, Data, Output))
+        Slides = XElement.Load(Output).Elements("slide").ToArray()
+        Assert.Equal({"Temp", "Pressure", "No Data", D & "flow", "No Data", "No Data", D & "warp", "Gate"},
+                     Slides.Skip(15).Select(Function(S) S.Elements("shape")(0).Value))
+        Assert.Equal(D & "warp.avi", ShapeAt(22, 4).@media)
     End Sub
 
 End Class

@@ -141,9 +141,10 @@ Public Class CollectionPairs
             ' On an empty collection this is a zero-length array, so any index throws
             ' IndexOutOfRangeException, which the handler below does not catch.
             Dim keys(Me._Pairs.Count - 1) As String
-            ' Keys come out lower-cased and in hash-table order. After further adds, the same
-            ' index may point to a different pair.
+            ' Keys come out lower-cased and in hash-table order, sorted when the collection was made
+            ' to sort its keys. After further adds, the same index may point to a different pair.
             Me._Pairs.Keys.CopyTo(keys, 0)
+            If Me._sortItems Then Array.Sort(keys)
             ' A returned key is the lower-case form, not the text passed to Add.
             If ReturnValue = CollectionPairsReturnValue.Key Then
                 Return keys(Index)

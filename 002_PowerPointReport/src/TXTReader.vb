@@ -107,7 +107,8 @@ Public Class TXTReader
                 arrTemp = strLine.Split(Delimiter)
 
                 ' The named-row cases need three or more columns. A row with one or two columns
-                ' stores its first column as both key and value.
+                ' stores its first column as both key and value, once, so repeated such rows and
+                ' blank lines are kept a single time.
                 If (arrTemp.Length > 2) Then
 
                     Select Case arrTemp(0) 'row identifier
@@ -155,7 +156,7 @@ Public Class TXTReader
 
                 Else
                     ' must be throw e.g. the "report name"
-                    PropertieCollection.Add(arrTemp(0), arrTemp(0))
+                    If PropertieCollection.Contains(arrTemp(0)) = False Then PropertieCollection.Add(arrTemp(0), arrTemp(0))
                 End If
 
             Loop
@@ -164,6 +165,7 @@ Public Class TXTReader
 
         Catch ex As Exception
 
+            If objStream IsNot Nothing Then objStream.Close()
             ' Any failure surfaces with this method's name as the message and the cause as
             ' InnerException.
             Throw (New System.Exception(MethodInfo.GetCurrentMethod.Name, ex))

@@ -112,6 +112,7 @@ Public Class PPTReport
         ' PowerPoint is started.
         If CStr(fileReader.ReadLine) <> "2009 1.0" Then
             MessageBox.Show("PowerPoint Generate Failure( Old Version error )")
+            fileReader.Close()
             Exit Sub
         End If
         'read title
@@ -183,7 +184,16 @@ Public Class PPTReport
 
         ' Opens the template writable, as a titled document and with a window, because all edits
         ' go through that window's selection.
-        objPres = objPresSet.Open(sTemplatePath, msoFlse, msoFlse, msoTrue)
+        Try
+            objPres = objPresSet.Open(sTemplatePath, msoFlse, msoFlse, msoTrue)
+        Catch ex As Exception
+            ' A template that cannot be opened ends the run, so the PowerPoint started above is quit,
+            ' unless it shows other presentations.
+            If objApp.Windows.Count <= 0 Then
+                objApp.Quit()
+            End If
+            Throw
+        End Try
 
         objSlides = objPres.Slides
 
@@ -343,15 +353,15 @@ Public Class PPTReport
         'Add Warp 
         curWindow.View.GotoSlide(WARP_PIC)
         objApp.WindowState = PpWindowState.ppWindowMinimized
-        If nWarp_Pic = 0 Then
+        If nWarp_Pic = 0 And File.Exists(sWarpMovieFile) = False Then
             ReplaceFindTextShape(curWindow, "EVMETO_FIGURES_TITLE", "No Data")
             ReplaceFindTextShape(curWindow, "EVMETO_FIGURES_DES", "")
         End If
         If File.Exists(sWarpMovieFile) Then
-            ' The movie goes on the template slide. A copy is made first, and nSlideIndex points
-            ' at it, so the first picture in the loop below lands on the copy and not on the movie
-            ' slide.
-            nSlideIndex = curWindow.Selection.SlideRange.Duplicate.SlideIndex
+            ' The movie goes on the template slide. When pictures follow, a copy is made first, and
+            ' nSlideIndex points at it, so the first picture in the loop below lands on the copy and
+            ' not on the movie slide.
+            If nWarp_Pic > 0 Then nSlideIndex = curWindow.Selection.SlideRange.Duplicate.SlideIndex
             sFilePath = sWarpMovieFile
             sFilePath = sFilePath.ToLower()
             j = sFilePath.LastIndexOf(".")
@@ -455,13 +465,13 @@ Public Class PPTReport
         nSlideIndex = -1
         curWindow.View.GotoSlide(FLOW_PIC)
         objApp.WindowState = PpWindowState.ppWindowMinimized
-        If nFlow_Pic = 0 Then
+        If nFlow_Pic = 0 And File.Exists(sFlowMovieFile) = False Then
             ReplaceFindTextShape(curWindow, "EVMETO_FIGURES_TITLE", "No Data")
             ReplaceFindTextShape(curWindow, "EVMETO_FIGURES_DES", "")
         End If
 
         If File.Exists(sFlowMovieFile) Then
-            nSlideIndex = curWindow.Selection.SlideRange.Duplicate.SlideIndex
+            If nFlow_Pic > 0 Then nSlideIndex = curWindow.Selection.SlideRange.Duplicate.SlideIndex
             sFilePath = sFlowMovieFile
             sFilePath = sFilePath.ToLower()
             j = sFilePath.LastIndexOf(".")
