@@ -95,10 +95,15 @@ namespace HtmlToWord_CSharp
 			{
 				Application.Run(new Form1() { htmlpath = args[0], FlowAVIpath = args[1], WarpAVIpath = args[2] });
 			}
+			else
+			{
+				// Other argument counts give no HTML path, so there is nothing to convert.
+				return;
+			}
       
 
-			// Form1_Shown ends the process with Environment.Exit, so in practice this is reached
-			// only for other argument counts, with htmlpath left null.
+			// Form1_Shown ends the process with Environment.Exit, so in practice this is not
+			// reached.
 			Form1 form1 = new Form1();
 			Application.Run(form1);
 		}
@@ -110,6 +115,7 @@ namespace HtmlToWord_CSharp
 		private void Form1_Shown(object sender, System.EventArgs e)
 		{
 			object oMissing = System.Reflection.Missing.Value;
+			object doNotSave = WdSaveOptions.wdDoNotSaveChanges;
 
 			ApplicationClass WordApp = null;
 
@@ -145,9 +151,12 @@ namespace HtmlToWord_CSharp
 				//Load HTML
 				webBrowser1.Visible = false;
 				webBrowser1.Navigate(htmlpath);
-				// A single DoEvents call pumps pending messages once so navigation can progress.
-				// Nothing here waits for DocumentCompleted.
-				Application.DoEvents(); //ナビゲーション完了待ち(イベント取りに行かせる)
+				// DoEvents pumps pending messages until the page has loaded, so that the whole
+				// page is selected and copied below.
+				while (webBrowser1.ReadyState != WebBrowserReadyState.Complete)
+				{
+					Application.DoEvents(); //ナビゲーション完了待ち(イベント取りに行かせる)
+				}
 
 
 				//Copy
@@ -170,7 +179,7 @@ namespace HtmlToWord_CSharp
 				// search loops. Forward = false makes each Execute search backward from the
 				// cursor.
 				WordApp.Selection.Find.Forward = false;
-				WordApp.Selection.Find.Wrap = WdFindWrap.wdFindAsk;
+				WordApp.Selection.Find.Wrap = WdFindWrap.wdFindStop;
 				WordApp.Selection.Find.Format = false;
 				WordApp.Selection.Find.MatchCase = false;
 				WordApp.Selection.Find.MatchWholeWord = false;
@@ -200,7 +209,10 @@ namespace HtmlToWord_CSharp
 					{
 						WordApp.Selection.Find.Text = "5.3";
 						// 見つからない文字列を指定して見つかるまで位置を移動
-						WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing);//1
+						if (WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing) == false)//1
+						{
+							break;
+						}
 
 						// 見つかった行にカーソルを移動
 						object wdLine = WdUnits.wdLine;
@@ -276,7 +288,10 @@ namespace HtmlToWord_CSharp
 					{
 						WordApp.Selection.Find.Text = "5.6";
 						// 見つからない文字列を指定して見つかるまで位置を移動
-						WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing);//1
+						if (WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing) == false)//1
+						{
+							break;
+						}
 
 						// 見つかった行にカーソルを移動
 						object wdLine = WdUnits.wdLine;
@@ -339,11 +354,12 @@ namespace HtmlToWord_CSharp
 				}
 				catch (System.Exception)
 				{
-					// A failed save only shows a message, and Word is still closed and quit below.
+					// A failed save only shows a message, and the document is still closed, without
+					// saving, and Word quit below.
 					MessageBox.Show("Some exception has occurred(File has opened?)", "error");
 				}
 				//Close Word application
-				((_Document)Doc).Close(ref oMissing, ref oMissing, ref oMissing);
+				((_Document)Doc).Close(ref doNotSave, ref oMissing, ref oMissing);
 				WordApp.Quit(ref oMissing, ref oMissing, ref oMissing);
 				// Releasing the COM reference and forcing a collection lets remaining runtime
 				// wrappers be finalized so Word can shut down.
@@ -354,11 +370,14 @@ namespace HtmlToWord_CSharp
 
 				GC.Collect();
 			}
-			catch (System.Runtime.InteropServices.COMException)
+			catch (System.Runtime.InteropServices.COMException ex)
 			{
+				// Word is quit without saving, so that no hidden Word is left running.
+				MessageBox.Show(ex.Message, "error");
+				WordApp.Quit(ref doNotSave, ref oMissing, ref oMissing);
             }
 			// Reached after normal completion and after any COMException from the block above,
-			// which is ignored.
+			// which is shown.
 			System.Environment.Exit(System.Environment.ExitCode);
 		}
 

@@ -20,6 +20,8 @@ namespace Microsoft.Office.Interop.Word
 
 	public enum WdFindWrap { wdFindStop, wdFindContinue, wdFindAsk }
 
+	public enum WdSaveOptions { wdDoNotSaveChanges }
+
 	public class ApplicationClass
 	{
 		public ApplicationClass()
