@@ -85,7 +85,7 @@ Public Class TXTReader
     Private Sub LoadObjBody(ByVal FileName As String)
 
         Dim strLine As String
-        Dim objStream As StreamReader
+        Dim objStream As StreamReader = Nothing
 
         ' Set here, before reading; the field initializer is not the delimiter that is used.
         Delimiter = Chr(9)
