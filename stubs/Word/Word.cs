@@ -16,9 +16,9 @@ namespace Microsoft.Office.Interop.Word
 {
 	public enum WdUnits { wdCharacter, wdLine, wdStory }
 
-	public enum WdMovementType { wdMove, wdExtend }
+	public enum WdMovementType { wdExtend }
 
-	public enum WdFindWrap { wdFindStop, wdFindContinue, wdFindAsk }
+	public enum WdFindWrap { wdFindStop }
 
 	public enum WdSaveOptions { wdDoNotSaveChanges }
 
