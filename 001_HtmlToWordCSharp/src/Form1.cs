@@ -138,14 +138,14 @@ namespace HtmlToWord_CSharp
 			{
 				
 				//Word.Doc 
-				Microsoft.Office.Interop.Word.Document Doc = (Microsoft.Office.Interop.Word.Document)WordApp.Documents.Add(ref oMissing, ref oMissing, ref oMissing, ref oMissing);
+				Microsoft.Office.Interop.Word.Document Doc = WordApp.Documents.Add(ref oMissing, ref oMissing, ref oMissing, ref oMissing);
 
 				//印刷領域を広げる
-				WordApp.Selection.PageSetup.RightMargin = WordApp.CentimetersToPoints((float)1);
+				WordApp.Selection.PageSetup.RightMargin = WordApp.CentimetersToPoints(1);
 				// CentimetersToPoints turns 1 cm into about 28.35 points for each margin.
-				WordApp.Selection.PageSetup.LeftMargin = WordApp.CentimetersToPoints((float)1);
-				WordApp.Selection.PageSetup.TopMargin = WordApp.CentimetersToPoints((float)1);
-				WordApp.Selection.PageSetup.BottomMargin = WordApp.CentimetersToPoints((float)1);
+				WordApp.Selection.PageSetup.LeftMargin = WordApp.CentimetersToPoints(1);
+				WordApp.Selection.PageSetup.TopMargin = WordApp.CentimetersToPoints(1);
+				WordApp.Selection.PageSetup.BottomMargin = WordApp.CentimetersToPoints(1);
 
 
 				//Load HTML
@@ -193,10 +193,10 @@ namespace HtmlToWord_CSharp
 				if (System.IO.File.Exists(FlowAVIpath))
 				{
 					// 最後まで移動
-					object wdline = WdUnits.wdStory;
+					object wdStory = WdUnits.wdStory;
 					// Moving to the end of the document makes the backward search start from the
 					// last occurrence.
-					WordApp.Selection.EndKey(ref wdline, ref oMissing);
+					WordApp.Selection.EndKey(ref wdStory, ref oMissing);
 
 					// "5.3"という文字列までカーソルを移動
 					//  移動するに失敗したら移動しないようにする。
@@ -209,7 +209,7 @@ namespace HtmlToWord_CSharp
 					{
 						WordApp.Selection.Find.Text = "5.3";
 						// 見つからない文字列を指定して見つかるまで位置を移動
-						if (WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing) == false)//1
+						if (WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing) == false)
 						{
 							break;
 						}
@@ -233,7 +233,7 @@ namespace HtmlToWord_CSharp
 
 						//左にカーソル位置を移動
 						object myunitValue = Microsoft.Office.Interop.Word.WdUnits.wdCharacter;
-						object countValue = (object)1;
+						object countValue = 1;
 						// Stepping one character left makes the next backward search begin before
 						// the line just rejected.
 						WordApp.Selection.MoveLeft(ref myunitValue, ref countValue, ref oMissing);
@@ -244,7 +244,7 @@ namespace HtmlToWord_CSharp
 					if (success == true)
 					{
 						object myunitValue = Microsoft.Office.Interop.Word.WdUnits.wdCharacter;
-						object countValue = (object)1;
+						object countValue = 1;
 						// Moves to the end of the selected line so TypeParagraph starts a new
 						// paragraph after it for the object.
 						WordApp.Selection.MoveRight(ref myunitValue, ref countValue, ref oMissing);
@@ -255,8 +255,8 @@ namespace HtmlToWord_CSharp
 						// オブジェクトのタイプ名、ファイル名、埋め込み方式の有無、ファイルへのリンクのあり無し、それ以外は未指定
 						object classType = "AVIFile";
 						object fileName = FlowAVIpath;
-						object link = (object)false;
-						object saveWithDocument = (object)false;
+						object link = false;
+						object saveWithDocument = false;
 
 						// wordにアイコンを貼り付ける
 						try
@@ -275,10 +275,10 @@ namespace HtmlToWord_CSharp
 				if (System.IO.File.Exists(WarpAVIpath))
 				{
 					// 最後まで移動
-					object wdline = WdUnits.wdStory;
+					object wdStory = WdUnits.wdStory;
 					// Same search as above but for "5.6". It restarts from the document end, so
 					// the earlier insertion does not change where it begins.
-					WordApp.Selection.EndKey(ref wdline, ref oMissing);
+					WordApp.Selection.EndKey(ref wdStory, ref oMissing);
 
 					// "5.6"という文字列までカーソルを移動
 					//  移動するに失敗したら移動しないようにする。
@@ -288,7 +288,7 @@ namespace HtmlToWord_CSharp
 					{
 						WordApp.Selection.Find.Text = "5.6";
 						// 見つからない文字列を指定して見つかるまで位置を移動
-						if (WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing) == false)//1
+						if (WordApp.Selection.Find.Execute(ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref oMissing) == false)
 						{
 							break;
 						}
@@ -310,7 +310,7 @@ namespace HtmlToWord_CSharp
 
 						//左にカーソル位置を移動
 						object myunitValue = Microsoft.Office.Interop.Word.WdUnits.wdCharacter;
-						object countValue = (object)1;
+						object countValue = 1;
 						WordApp.Selection.MoveLeft(ref myunitValue, ref countValue, ref oMissing);
 						counter++;
 					}
@@ -319,7 +319,7 @@ namespace HtmlToWord_CSharp
 					if (success == true)
 					{
 						object myunitValue = Microsoft.Office.Interop.Word.WdUnits.wdCharacter;
-						object countValue = (object)1;
+						object countValue = 1;
 						WordApp.Selection.MoveRight(ref myunitValue, ref countValue, ref oMissing);
 
 						// 段落挿入
@@ -328,8 +328,8 @@ namespace HtmlToWord_CSharp
 						// オブジェクトのタイプ名、ファイル名、埋め込み方式の有無、ファイルへのリンクのあり無し、それ以外は未指定
 						object classType = "AVIFile";
 						object fileName = WarpAVIpath;
-						object link = (object)false;
-						object saveWithDocument = (object)false;
+						object link = false;
+						object saveWithDocument = false;
 
 						// wordにアイコンを貼り付ける
 						try
