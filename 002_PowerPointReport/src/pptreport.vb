@@ -571,9 +571,9 @@ Public Class PPTReport
         Next
 
         nSlideIndex = -1
-        ' Slide 6 is INFO_MODEL_PIC. It lies before every duplicated section, so its index is
-        ' unchanged at this point.
-        curWindow.View.GotoSlide(6)
+        ' INFO_MODEL_PIC lies before every duplicated section, so its index is unchanged at this
+        ' point.
+        curWindow.View.GotoSlide(INFO_MODEL_PIC)
         objApp.WindowState = PpWindowState.ppWindowMinimized
         If File.Exists(sModelPicFile1) Then
             FindImageShapeAndAddPicture(curWindow, "IMAGE1", sModelPicFile1)
@@ -583,7 +583,7 @@ Public Class PPTReport
         End If
 
         Try
-            objPres.SaveAs(sOutputPath, SUM_FLOW, MsoTriState.msoTriStateMixed)
+            objPres.SaveAs(sOutputPath, PpSaveAsFileType.ppSaveAsDefault, MsoTriState.msoTriStateMixed)
         Catch comex As COMException
             MessageBox.Show("Unknow Exception (File " & sOutputPath & " has opened?)")
         End Try

@@ -24,6 +24,10 @@ Namespace Microsoft.Office.Interop.PowerPoint
         ppWindowMinimized
     End Enum
 
+    Public Enum PpSaveAsFileType
+        ppSaveAsDefault = 11
+    End Enum
+
     Public Class Application
         Friend Active As DocumentWindow
 
@@ -83,7 +87,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         ''' Writes the same XML. Paragraph breaks (CR) are written as character references, so they
         ''' survive the next load.
         ''' </summary>
-        Public Sub SaveAs(ByVal FileName As String, ByVal FileFormat As Integer, ByVal EmbedTrueTypeFonts As MsoTriState)
+        Public Sub SaveAs(ByVal FileName As String, ByVal FileFormat As PpSaveAsFileType, ByVal EmbedTrueTypeFonts As MsoTriState)
             Using Writer = XmlWriter.Create(FileName, New XmlWriterSettings With {.Indent = True, .NewLineHandling = NewLineHandling.Entitize})
                 Document.Save(Writer)
             End Using
