@@ -44,9 +44,6 @@ Public Class PPTReport
     ''' the picture sections from the last slide backwards, saves to sOutputPath and closes.
     ''' </summary>
     Public Sub CreateFile(ByVal sTemplatePath As String, ByVal sCntPath As String, ByVal sOutputPath As String)
-        'Open EvmeTo PowerPoint template
-        Dim msoTrue As Object = MsoTriState.msoTrue
-        Dim msoFlse As Object = MsoTriState.msoFalse
         'define slide type string
         Dim sTagArray As StringCollection = New StringCollection
         sTagArray.Add("[Cover]")
@@ -106,11 +103,11 @@ Public Class PPTReport
         Dim j As Integer
         Dim sItemPath As String
         Dim sItemDescription As String
-        Dim fileReader As Object 'use .net net streamreader to aoid vb-style box
+        Dim fileReader As StreamReader 'use .net net streamreader to aoid vb-style box
         fileReader = New StreamReader(sCntPath)
         ' The first line must match this header exactly. Any other file is rejected before
         ' PowerPoint is started.
-        If CStr(fileReader.ReadLine) <> "2009 1.0" Then
+        If fileReader.ReadLine <> "2009 1.0" Then
             MessageBox.Show("PowerPoint Generate Failure( Old Version error )")
             fileReader.Close()
             Exit Sub
@@ -185,7 +182,7 @@ Public Class PPTReport
         ' Opens the template writable, as a titled document and with a window, because all edits
         ' go through that window's selection.
         Try
-            objPres = objPresSet.Open(sTemplatePath, msoFlse, msoFlse, msoTrue)
+            objPres = objPresSet.Open(sTemplatePath, MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
         Catch ex As Exception
             ' A template that cannot be opened ends the run, so the PowerPoint started above is quit,
             ' unless it shows other presentations.
@@ -650,15 +647,15 @@ Public Class PPTReport
     Public Sub ReadPictureBlock(ByRef file As StreamReader, ByRef sFileArray As StringCollection, ByRef sTagArray As StringCollection, ByRef sDescriptionArray As StringCollection, ByVal bPTBlock As Boolean)
         Dim sBuf As String
         Dim sDescription As String
-        Dim sPicName As Object = ""
+        Dim sFlag As String = ""
         sBuf = file.ReadLine
-        Dim nNum As Integer
+        Dim nFlag As Integer
         Dim nPTIndex As Integer
         For nPTIndex = 1 To CInt(sBuf)
             sBuf = file.ReadLine
-            GetToken(sBuf, sPicName, 0)
-            nNum = CInt(sPicName)
-            If nNum = 1 Then
+            GetToken(sBuf, sFlag, 0)
+            nFlag = CInt(sFlag)
+            If nFlag = 1 Then
                 ' PT entry lines hold one token between the flag and the path, and the other lines
                 ' hold four. The flag goes first, then those tokens, and the rest of the line,
                 ' spaces included, is the path.
@@ -685,7 +682,7 @@ Public Class PPTReport
                     sDescription = sDescription.TrimEnd(vbCr)
                 End If
             End While
-            If nNum = 1 Then
+            If nFlag = 1 Then
                 sDescriptionArray.Add(sDescription)
             End If
 
@@ -702,25 +699,25 @@ Public Class PPTReport
         Dim sDescription As String
         Dim sTitle As String
         Dim sFile As String
-        Dim sPicName As Object = ""
+        Dim sFlag As String = ""
 
         sBuf = file.ReadLine
-        Dim nNum As Integer
+        Dim nFlag As Integer
         Dim nPTIndex As Integer
         For nPTIndex = 1 To CInt(sBuf)
             sBuf = file.ReadLine
-            GetToken(sBuf, sPicName, 0)
-            nNum = CInt(sPicName)
-            If nNum = 1 Then
+            GetToken(sBuf, sFlag, 0)
+            nFlag = CInt(sFlag)
+            If nFlag = 1 Then
                 TrimToNext(sBuf, sBuf)
                 sTitle = LastLeftof(sBuf, "|")
                 sTitle = sTitle.Trim()
                 sFile = LastRightof(sBuf, "|")
                 sFile = sFile.Trim()
                 If System.IO.File.Exists(sFile) = False Then
-                    nNum = 0
+                    nFlag = 0
                 End If
-                If nNum = 1 Then
+                If nFlag = 1 Then
                     sTitleArray.Add(sTitle)
                     sFileArray.Add(sFile)
                 End If
@@ -734,7 +731,7 @@ Public Class PPTReport
                     sDescription = sDescription.TrimEnd(vbCr)
                 End If
             End While
-            If nNum = 1 Then
+            If nFlag = 1 Then
                 sDescriptionArray.Add(sDescription)
             End If
         Next
@@ -806,9 +803,9 @@ Public Class PPTReport
     ''' throws.
     ''' </summary>
     Public Function Leftof(ByVal str As String, ByVal value As String) As String
-        Dim lnght As Integer
-        lnght = str.IndexOf(value)
-        str = str.Substring(0, lnght)
+        Dim nIndex As Integer
+        nIndex = str.IndexOf(value)
+        str = str.Substring(0, nIndex)
         Return str
     End Function
     ''' <summary>
@@ -816,9 +813,9 @@ Public Class PPTReport
     ''' Temp.jpg.
     ''' </summary>
     Public Function Rightof(ByVal str As String, ByVal value As String) As String
-        Dim lnght As Integer
-        lnght = str.IndexOf(value)
-        str = str.Substring(lnght + value.Length, str.Length - lnght - value.Length)
+        Dim nIndex As Integer
+        nIndex = str.IndexOf(value)
+        str = str.Substring(nIndex + value.Length, str.Length - nIndex - value.Length)
         Return str
     End Function
     ''' <summary>
@@ -826,9 +823,9 @@ Public Class PPTReport
     ''' dot or bar in the string.
     ''' </summary>
     Public Function LastLeftof(ByVal str As String, ByVal value As String) As String
-        Dim lnght As Integer
-        lnght = str.LastIndexOf(value)
-        str = str.Substring(0, lnght)
+        Dim nIndex As Integer
+        nIndex = str.LastIndexOf(value)
+        str = str.Substring(0, nIndex)
         Return str
     End Function
     ''' <summary>
@@ -837,9 +834,9 @@ Public Class PPTReport
     ''' still works.
     ''' </summary>
     Public Function LastRightof(ByVal str As String, ByVal value As String) As String
-        Dim lnght As Integer
-        lnght = str.LastIndexOf(value)
-        str = str.Substring(lnght + value.Length, str.Length - lnght - value.Length)
+        Dim nIndex As Integer
+        nIndex = str.LastIndexOf(value)
+        str = str.Substring(nIndex + value.Length, str.Length - nIndex - value.Length)
         Return str
     End Function
 
@@ -849,12 +846,12 @@ Public Class PPTReport
     ''' </summary>
     Public Sub FindTextShape(ByRef CurWindow As DocumentWindow, ByVal sTag As String)
         Dim i As Integer
-        Dim lnght As Integer
+        Dim nLength As Integer
         For i = 1 To CurWindow.Selection.SlideRange.Shapes.Count
             Try
-                lnght = CurWindow.Selection.SlideRange.Shapes(i).TextFrame.TextRange.Length
+                nLength = CurWindow.Selection.SlideRange.Shapes(i).TextFrame.TextRange.Length
                 CurWindow.Selection.SlideRange.Shapes(i).Select(MsoTriState.msoTrue)
-                CurWindow.Selection.SlideRange.Shapes(i).TextFrame.TextRange.Characters(1, lnght).Select()
+                CurWindow.Selection.SlideRange.Shapes(i).TextFrame.TextRange.Characters(1, nLength).Select()
                 If CurWindow.Selection.SlideRange.Shapes(i).TextFrame.TextRange.Text.Contains(sTag) Then
                     Exit Sub
                 End If
@@ -893,12 +890,12 @@ Public Class PPTReport
     ''' </summary>
     Public Sub FindTextShape_2(ByRef CurWindow As DocumentWindow, ByVal sTag As String)
         Dim i As Integer
-        Dim lnght As Integer
+        Dim nLength As Integer
         For i = 1 To CurWindow.Selection.SlideRange.Shapes.Count
             Try
                 CurWindow.Selection.SlideRange.Shapes(i).Select(MsoTriState.msoTrue)
-                lnght = CurWindow.Selection.TextRange.Length
-                CurWindow.Selection.TextRange.Characters(1, lnght).Select()
+                nLength = CurWindow.Selection.TextRange.Length
+                CurWindow.Selection.TextRange.Characters(1, nLength).Select()
                 If CurWindow.Selection.TextRange.Text.Contains(sTag) Then
                     Exit Sub
                 End If
