@@ -90,10 +90,10 @@ Public Class CollectionPairs
     ''' Reads a value from the key/value pair collection
     ''' </summary>
     ''' <param name="key">Key used to find the returning value and an index defines wich value must be returned</param>
-    Public Overloads ReadOnly Property item(ByVal key As String, ByVal index As CollectionPairsReturnValue) As String
+    Public Overloads ReadOnly Property item(ByVal key As String, ByVal ReturnValue As CollectionPairsReturnValue) As String
         Get
             ' The second argument does not change the result; see GetValue for a string key.
-            Return Me.GetValue(key, index)
+            Return Me.GetValue(key, ReturnValue)
         End Get
     End Property
 
@@ -126,7 +126,7 @@ Public Class CollectionPairs
     ''' The return-kind argument is not read here. A key lookup always yields the stored value, or
     ''' Nothing when the key is absent.
     ''' </summary>
-    Protected Overloads Function GetValue(ByVal key As String, ByVal index As CollectionPairsReturnValue) As String
+    Protected Overloads Function GetValue(ByVal key As String, ByVal ReturnValue As CollectionPairsReturnValue) As String
         ' Return the value stored for the key
         Try
             Return Me._Pairs(key)

@@ -150,7 +150,7 @@ Public Class TXTReader
                         ' dictionary rejects duplicates.
                         Case Else
                             ' Aggiungo proprieta'
-                            PropertieCollection.Add(arrTemp(0), arrTemp(1).Substring(0, arrTemp(1).Length))
+                            PropertieCollection.Add(arrTemp(0), arrTemp(1))
 
                     End Select
 
